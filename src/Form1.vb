@@ -274,17 +274,17 @@ Public Class Form1
         ''' </summary>
         Public Sub New(F As Form1)
             ' Берем параметры введенные на форме
-            Org = Trim(F.Org_TextBox.Text)
-            Report = Trim(F.Report_TextBox.Text)
-            Perf = Trim(F.Perf_TextBox.Text)
-            Year = Trim(F.Year_TextBox.Text)
-            AnnexNmb = Trim(F.AnnexNmb_TextBox.Text)
-            AnnexNmb1 = Trim(F.AnnexNmb1_TextBox.Text)
-            AnnexName = Trim(F.AnnexName_TextBox.Text)
-            Scale = Trim(F.Scale_TextBox.Text)
-            ScaleQual = Trim(F.ScaleQual_TextBox.Text)
-            Autor = Trim(F.Autor_TextBox.Text)
-            Comp = Trim(F.Comp_TextBox.Text)
+            Org = F.Org_TextBox.Text.Trim()
+            Report = F.Report_TextBox.Text.Trim()
+            Perf = F.Perf_TextBox.Text.Trim()
+            Year = F.Year_TextBox.Text.Trim()
+            AnnexNmb = F.AnnexNmb_TextBox.Text.Trim()
+            AnnexNmb1 = F.AnnexNmb1_TextBox.Text.Trim()
+            AnnexName = F.AnnexName_TextBox.Text.Trim()
+            Scale = F.Scale_TextBox.Text.Trim()
+            ScaleQual = F.ScaleQual_TextBox.Text.Trim()
+            Autor = F.Autor_TextBox.Text.Trim()
+            Comp = F.Comp_TextBox.Text.Trim()
         End Sub
         ''' <summary>
         ''' Returns "" when all required fields are filled. Otherwise it returns the missing field
