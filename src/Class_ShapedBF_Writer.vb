@@ -51,19 +51,20 @@ Class ShapedBF_Writer
         hSHP = 0
     End Sub
     Public Function WriteDbf(ByVal FieldValues As List(Of Object)) As String
-        ' The record index advances before the count check, so each call gets its own index. Each
-        ' dbf record pairs with the shape appended after it.
-        nRec += 1
+        ' The record index advances only for a call that writes its record, so each dbf record
+        ' pairs with the shape appended after it.
         If FieldValues.Count <> Fields.Count Then
             Return "неверное обращение к программе WriteDbf"
         End If
+        nRec += 1
         For i = 0 To Fields.Count - 1
             Dim CurField As dbfFieldDef = Fields(i)
             Try
                 Select Case CurField.FieldType
                     Case DBFFieldType.FTInteger
                         ' A value that cannot convert to the column type throws here. Fields
-                        ' before it in this record are already written.
+                        ' before it in this record are already written; the next call writes
+                        ' over them.
                         Dim MyValue As Integer = FieldValues(i)
                         DBFWriteIntegerAttribute(hDbf, nRec, i, MyValue)
                     Case DBFFieldType.FTDouble
@@ -77,6 +78,7 @@ Class ShapedBF_Writer
                         DBFWriteLogicalAttribute(hDbf, nRec, i, MyValue)
                 End Select
             Catch e As Exception
+                nRec -= 1
                 Return "ошибка при выводе в dbf поля #" + Trim(Str(i))
             End Try
         Next

@@ -17,11 +17,11 @@ Public Class Form1
         ' Этот код требуется для конструктора форм Windows Form.
         InitializeComponent()
         FlagSpl = 0
-        Start()
-        ' With MyStampDoc set to Nothing, Paint returns at once and the zoom list is hidden until
-        ' the next field edit rebuilds the stamp.
+        ' The empty view is set up first (zoom 100%), then Start builds and shows the stamp of the
+        ' default field values.
         MyStampDoc = Nothing
         ShowMyStampDoc()
+        Start()
     End Sub
 #End Region
 
@@ -889,6 +889,7 @@ Public Class Form1
                     LnPth.AddLine(x1, y1, x2, y2)
                     Graphics.DrawPath(MyPen, LnPth)
                     LnPth.Reset()
+                    LnPth.Dispose()
                 Next
                 MyPen.Dispose()
                 Graphics.PageUnit = oldPgUnit
@@ -992,6 +993,7 @@ Public Class Form1
             LnPth.AddLine(X1, Y1, X2, Y2)
             Graphics.DrawPath(MyPen, LnPth)
             LnPth.Reset()
+            LnPth.Dispose()
             MyPen.Dispose()
             Graphics.PageUnit = oldPgUnit
         End Sub

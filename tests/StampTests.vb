@@ -84,12 +84,12 @@ Public Class StampTests
     End Function
 
     <Fact>
-    Public Sub StartFillsYearAndOrganisationAndLeavesThePreviewBlank()
+    Public Sub StartFillsYearAndOrganisationAndShowsTheirStamp()
         Using F As New Form1
             Assert.Equal(CStr(Now.Year), F.Year_TextBox.Text)
             Assert.Equal("Центр" + vbCrLf + "картографических работ" + vbCrLf + "«Пример»", F.Org_TextBox.Text)
-            Assert.Null(Doc(F))
-            Assert.False(F.PreviewMapSc_ToolStripComboBox.Available)
+            Assert.Contains("картографических работ", Texts(Doc(F)))
+            Assert.True(F.PreviewMapSc_ToolStripComboBox.Available)
         End Using
     End Sub
 
@@ -239,6 +239,17 @@ Public Class StampTests
                 Assert.Equal(Before(N), File.ReadAllBytes(N))
             Next
         End Using
+        ' A call that fails writes no record, so the next record still pairs with the first shape
+        Dim Wrt As New ShapedBF_Writer(Path.Combine(Folder, "Lines"), New List(Of dbfFieldDef) From {New dbfFieldDef("L_code", MapTools.ShapeLib.DBFFieldType.FTInteger),
+                                       New dbfFieldDef("Size", MapTools.ShapeLib.DBFFieldType.FTDouble, 10, 2)}, MapTools.ShapeLib.ShapeType.SHPT_ARC)
+        Assert.Equal("", Wrt.Open())
+        Dim Line As New List(Of PointD) From {New PointD(0, 0), New PointD(1, 1)}
+        Assert.NotEqual("", Wrt.WriteSimpleLine(New List(Of Object) From {1}, Line))
+        Assert.NotEqual("", Wrt.WriteSimpleLine(New List(Of Object) From {2, "abc"}, Line))
+        Assert.Equal("", Wrt.WriteSimpleLine(New List(Of Object) From {3, 1.5}, Line))
+        Wrt.Close()
+        Assert.Equal({({"L_code", "Size"}), ({"3", "1.50"})}, ReadDbf(Path.Combine(Folder, "Lines.dbf")))
+        Assert.Equal(100 + 8, New FileInfo(Path.Combine(Folder, "Lines.shx")).Length)
         Directory.Delete(Folder, True)
     End Sub
 
