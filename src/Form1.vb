@@ -339,7 +339,6 @@ Public Class Form1
         ''' </summary>
         Public Sub New(MyPar As Parameters)
             Dim a As String
-            Dim a1 As String
             ' Формируем перечень используемых фрагментов
             FrDefs = New List(Of FragmentDef)
             StampText1 = New TxtFragmentDef(499098, "Times New Roman", 8, False, False, False, "Направляющая для бледных текстов штампа")
@@ -477,9 +476,9 @@ Public Class Form1
             PlaceElements()
         End Sub
         Public Sub PlaceElements()
-            Dim ymax, ymax2, ystep As Double
+            Dim ymax, ymax2 As Double
             Dim LinkPoint, VLine1, HLine1, VLine2, HLine2 As PointD
-            Dim MaxWidth, MaxWidth2 As Double
+            Dim MaxWidth As Double
             Dim xstep As Double
             Dim WidthPerf As Double
             ' Устанавливаем высоты
