@@ -379,7 +379,7 @@ Public Class Form1
             Cells.Add(YearCell)
             ' Ячейки блока о приложении
             AnnexNameCell = New StampCell(StampParagraphGroup.HorizontalLocation.InCenter, StampParagraphGroup.VerticalLocation.InCenter)
-            AnnexNameCell.AddParagraph(New StampParagraph(MyPar.AnnexName.ToString, StampText2, splDrawTextWithAlignment.LineAlignment.InCenter))
+            AnnexNameCell.AddParagraph(New StampParagraph(MyPar.AnnexName, StampText2, splDrawTextWithAlignment.LineAlignment.InCenter))
             Cells.Add(AnnexNameCell)
             AnnexNmbCell = New StampCell(StampParagraphGroup.HorizontalLocation.ToLeft, StampParagraphGroup.VerticalLocation.InCenter)
             AnnexNmbCell.AddParagraph(New StampParagraph("Приложение " + MyPar.AnnexNmb, StampText1, splDrawTextWithAlignment.LineAlignment.ToLeft))
@@ -919,7 +919,6 @@ Public Class Form1
                     PointL.Add(New XY(TxtPrt.BoundRect.xRight, MyFrameHeight - TxtPrt.BoundRect.yCenter))
                     a = Wrt.WriteSimpleLine(Recs, PointL)
                     If a <> "" Then Return a
-                    Continue For
                 Next
             Next
             Return ""
@@ -1045,7 +1044,7 @@ Public Class Form1
         Inherits FragmentDef
         Public FontName As String
         Public Bold As Boolean
-        Public [Italic] As Boolean
+        Public Italic As Boolean
         Public ToUpper As Boolean 'Все написанные в верхнем регистре
         Public Sub New(_Bcode As Integer, _FontName As String, _Size As Double, Optional _Bold As Boolean = False, Optional _Italic As Boolean = False, Optional _ToUpper As Boolean = False, Optional _BcodeTxt As String = "")
             Bcode = _Bcode
@@ -1053,11 +1052,11 @@ Public Class Form1
             FontName = _FontName
             Size = _Size
             Bold = _Bold
-            [Italic] = _Italic
+            Italic = _Italic
             ToUpper = _ToUpper
         End Sub
         Public Function Format() As splTxtFormat
-            Return New splTxtFormat(splFormatType.TextPoints, Size, Nothing, FontName, Bold, [Italic], False, 0)
+            Return New splTxtFormat(splFormatType.TextPoints, Size, Nothing, FontName, Bold, Italic, False, 0)
         End Function
     End Class
     Private Class LineFragmentDef
