@@ -208,7 +208,7 @@ Public Class Form1
     ''' The cases follow the order of the items in the list: 100%, 150%, 50%, 25%. Any other index
     ''' falls back to 100%.
     ''' </summary>
-    Private Sub PreviewMapSc_ToolStripComboBox_Click(sender As System.Object, e As System.EventArgs) Handles PreviewMapSc_ToolStripComboBox.SelectedIndexChanged
+    Private Sub PreviewMapSc_ToolStripComboBox_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles PreviewMapSc_ToolStripComboBox.SelectedIndexChanged
         Select Case PreviewMapSc_ToolStripComboBox.SelectedIndex
             Case 0
                 DocScFactor = 1.0
@@ -785,16 +785,16 @@ Public Class Form1
 
         Public Sub Init(Graphics As Graphics)
             ' Размещает параграфы согласно вертикального интервала и правил монтажа абзацев в ячейке
-            Dim ymax As Double = 0
+            Dim MaxWidth As Double = 0
             Dim X, Y As Double
             If Els.Count = 0 Then Return
             ' Вычисляем первоначальную площадь
             For j = 0 To Els.Count - 1
                 Els(j).Init(Graphics)
-                ' Despite its name, ymax here collects the widest paragraph width. That width is
-                ' the common line that paragraphs align against. Example: widths 30 and 20 mm with
-                ' InCenter move the narrower one right by 5 mm.
-                ymax = Math.Max(ymax, Els(j).txtArea.width)
+                ' MaxWidth collects the widest paragraph width, the common line that paragraphs
+                ' align against. Example: widths 30 and 20 mm with InCenter move the narrower one
+                ' right by 5 mm.
+                MaxWidth = Math.Max(MaxWidth, Els(j).txtArea.width)
             Next
             ' Paragraphs are stacked top to bottom with a gap of dltYpar (1 mm). Each Y is read
             ' from the previous paragraph after that paragraph has already been moved, so this
@@ -811,9 +811,9 @@ Public Class Form1
                     Case splDrawTextWithAlignment.LineAlignment.ToLeft
                         X = 0
                     Case splDrawTextWithAlignment.LineAlignment.ToRight
-                        X = ymax - Els(j).txtArea.width
+                        X = MaxWidth - Els(j).txtArea.width
                     Case splDrawTextWithAlignment.LineAlignment.InCenter
-                        X = (ymax - Els(j).txtArea.width) / 2
+                        X = (MaxWidth - Els(j).txtArea.width) / 2
                 End Select
                 Els(j).Txt.Move(X, Y)
             Next
